@@ -8,6 +8,5 @@ Public Class frmAbout
         Controls.Add(cmdOK)
         AcceptButton = cmdOK
         Text = "关于"
-        FormBorderStyle = FormBorderStyle.FixedDialog
     End Sub
 End Class

@@ -1,6 +1,6 @@
 ' Stand-in for the outside library's EasyBase module, which no registry serves. Its item editor is
 ' not rebuilt: a plain window with the item's row.
-Namespace Easy.Win.EasyBase
+Namespace EasyBase
     Public Class EasyBase
         Inherits EasyModule(Of EventHandler)
 

@@ -1,5 +1,5 @@
 ' Stand-in for the outside library's EasyReport module and its grid, which no registry serves.
-Namespace Easy.Win.EasyReport
+Namespace EasyReport
     Public Class EasyReport
         Inherits EasyModule(Of EventHandler)
         Public StatusBarStatePanel, StatusBarHelpPanel As StatusBarPanel
@@ -26,7 +26,7 @@ Namespace Easy.Win.EasyReport
     End Class
 End Namespace
 
-Namespace Easy.Win.EasyGrid
+Namespace EasyGrid
     ''' <summary>The report grid: its rows and the current one.</summary>
     Public Class EasyGrid
         Public Rows As DataTable

@@ -1,6 +1,6 @@
 ' Stand-in for the outside library's EasyUser module, which no registry serves: sign-in from settings
 ' (environment variables) with the trial in force; its help and script engine are plain stand-ins.
-Namespace Easy.Win.EasyUser
+Namespace EasyUser
     Public Class EasyUser
         Inherits EasyModule(Of EventHandler)
         Public ProgramName, LoginFormText, ProgramVersion, DBName, SoftKey, UKey, PowerClass2Text, RegisterAttachKey As String
@@ -14,9 +14,7 @@ Namespace Easy.Win.EasyUser
         End Function
 
         Private Shared Function ConnectionString(ByVal Server As String, ByVal Database As String) As String
-            Dim Builder As New MySqlConnectionStringBuilder With {.Server = Server, .Database = Database,
-                .UserID = Setting("EASY_DB_USER", "root"), .Password = Setting("EASY_DB_PASSWORD", "")}
-            Return Builder.ConnectionString
+            Return "Server=" & Server & ";Database=" & Database & ";User ID=" & Setting("EASY_DB_USER", "root") & ";Password=" & Setting("EASY_DB_PASSWORD", "") & ";Pooling=false"
         End Function
 
         ''' <summary>Signs EASY_LOGIN_USER in on DBName, within the trial days from the first sign-in here.</summary>

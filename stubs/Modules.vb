@@ -1,6 +1,6 @@
 ' Stand-ins for the outside library's other modules (EasyBill, EasyWhere, EasyPrint, EasyMenu,
 ' EasyOA) and for EasyRSGZ, which no registry serves.
-Namespace Easy.Win.EasyBill
+Namespace EasyBill
     Public Class EasyBill
         Inherits EasyModule(Of EventHandler)
         Public StatusBarStatePanel, StatusBarHelpPanel As StatusBarPanel
@@ -18,7 +18,7 @@ Namespace Easy.Win.EasyBill
     End Class
 End Namespace
 
-Namespace Easy.Win.EasyWhere
+Namespace EasyWhere
     Public Class EasyWhere
         Inherits EasyModule(Of EventHandler)
     End Class
@@ -27,25 +27,25 @@ Namespace Easy.Win.EasyWhere
     End Class
 End Namespace
 
-Namespace Easy.Win.EasyPrint
+Namespace EasyPrint
     Public Class EasyPrint
         Inherits EasyModule
     End Class
 End Namespace
 
-Namespace Easy.Win.MainMenu
+Namespace MainMenu
     Public Class EasyMenu
         Inherits EasyModule
     End Class
 End Namespace
 
-Namespace Easy.Win.OA
+Namespace OA
     Public Class EasyOA
         Inherits EasyModule
     End Class
 End Namespace
 
-Namespace EasyRSGZ
+Namespace Global.EasyRSGZ
     Public Class EasyRSGZ
         Inherits Easy.Win.EasyModule(Of EventHandler)
     End Class

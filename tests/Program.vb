@@ -24,23 +24,26 @@ Module Program
         Next
     End Sub
 
-    ''' <summary>Starts part.exe as LoginUser; once its connection is idle, past the sign-in, it must still run, and is ended.</summary>
+    ''' <summary>Starts part.exe as LoginUser; once its connection idles, past the sign-in, it must run still, and is ended.</summary>
     Sub RunProgram(ByVal LoginUser As String)
         Dim Info As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "part.exe") & """") With {.UseShellExecute = False}
         Info.EnvironmentVariables("EASY_LOGIN_USER") = LoginUser
         Dim LastConnection As Long = Server.GetSingleValue("Select Max(ID) from information_schema.PROCESSLIST")
         Using Program As Process = Process.Start(Info)
             Dim Deadline As Date = Now.AddSeconds(60)
-            Do Until Server.GetSingleValue("Select Count(*) from information_schema.PROCESSLIST Where ID>@p0 And DB='EasyRsGz' And Command='Sleep' And Time>=2", LastConnection) > 0 OrElse Now > Deadline
-                Threading.Thread.Sleep(200)
-            Loop
-            Assert.False(Program.HasExited)
-            Program.Kill()
-            Program.WaitForExit()
+            Try
+                Do Until Server.GetSingleValue("Select Count(*) from information_schema.PROCESSLIST Where ID>@p0 And DB='EasyRsGz' And Command='Sleep' And Time>=2", LastConnection) > 0
+                    Assert.True(Now < Deadline)
+                    Threading.Thread.Sleep(200)
+                Loop
+                Assert.False(Program.HasExited)
+            Finally
+                If Not Program.HasExited Then Program.Kill()
+            End Try
         End Using
     End Sub
 
-    ''' <summary>Starts part.exe once, which installs the database on a first start, then runs Sub Main here.</summary>
+    ''' <summary>Starts part.exe once, which installs the database if missing, then runs Sub Main here.</summary>
     Sub Start()
         If Started Then Return
         RunProgram("admin")
