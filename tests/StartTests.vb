@@ -46,7 +46,7 @@ Public Class StartTests
         File.WriteAllText(Path.Combine(Folder, "AutoSignIn-201"), "1")
         File.Delete(Path.Combine(Folder, "SignIn-201"))
         Dim ServerDate As String = Format(EasyUser.GetServerDate, "yyyy-MM-dd")
-        For Each Start As Integer In {1, 2}
+        For Each Run As Integer In {1, 2}
             RunProgram("signer")
             Assert.Equal(1L, Cnn.GetSingleValue("Select Count(*) from chk_Emp_WorkCard_Data Where FEmpID=@p0 And FCardID=@p1 And FDeptID=@p2 And FDate=@p3", 201, "C201", 7, ServerDate))
             Assert.Equal(ServerDate, File.ReadAllText(Path.Combine(Folder, "SignIn-201")))
