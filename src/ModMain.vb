@@ -94,15 +94,15 @@ Module ModMain
             EasyOA.Connection = Cnn
             EasyOA.UserID = UserID
 
-            Dim sEmployeeID As Integer
-            sEmployeeID = EasyUser.GetLoginEmployeeID
+            Dim employeeID As Integer
+            employeeID = EasyUser.GetLoginEmployeeID
             ' Sign-in is attempted only when the login user is linked to an employee record (ID
             ' above zero).
-            If sEmployeeID > 0 Then
+            If employeeID > 0 Then
                 ' Auto sign-in is opt-in per employee and is stored as a local value on this
                 ' machine. Only the exact string "1" enables it.
-                If EasyUser.ReadLocalValue("AutoSignIn-" & sEmployeeID, "") = "1" Then
-                    Dim oldDate As String = EasyUser.ReadLocalValue("SignIn-" & sEmployeeID, "")
+                If EasyUser.ReadLocalValue("AutoSignIn-" & employeeID, "") = "1" Then
+                    Dim oldDate As String = EasyUser.ReadLocalValue("SignIn-" & employeeID, "")
                     ' The date comes from the server, not the local clock, so every client agrees
                     ' on what today is.
                     Dim nowDate As String = Format(EasyUser.GetServerDate, "yyyy-MM-dd")
@@ -110,15 +110,15 @@ Module ModMain
                     ' sign-in row per employee per day from this machine.
                     If oldDate <> nowDate Then
                         Dim drEmp As DataRow
-                        drEmp = Cnn.GetSingleRow("Select IsNull(FWorkCardID,'') as FWorkCardID,FParentID from t_Employee Where FID=" & sEmployeeID)
+                        drEmp = Cnn.GetSingleRow("Select IsNull(FWorkCardID,'') as FWorkCardID,FParentID from t_Employee Where FID=" & employeeID)
                         Dim sSql As String
                         sSql = "Insert Into chk_Emp_WorkCard_Data(FDate,FCardID,FEmpID,FDeptID,FDateTime)" & _
-                        "values('" & nowDate & "','" & Easy.Win.EasyFC.SQLEncode(drEmp("FWorkCardID")) & "'," & sEmployeeID & "," & _
+                        "values('" & nowDate & "','" & Easy.Win.EasyFC.SQLEncode(drEmp("FWorkCardID")) & "'," & employeeID & "," & _
                         drEmp("FParentID") & ",getdate())"
                         Cnn.Execute(sSql)
                         ' The date is saved only after the insert runs, so a later login on the
                         ' same day skips the insert.
-                        EasyUser.SaveLocalValue("SignIn-" & sEmployeeID, nowDate)
+                        EasyUser.SaveLocalValue("SignIn-" & employeeID, nowDate)
                     End If
                 End If
             End If
