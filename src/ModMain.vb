@@ -245,18 +245,18 @@ Module ModMain
                         sSql = "FName_Spell='" & Easy.Win.EasyFC.SQLEncode(Easy.Win.EasyFC.GetChineseSpell(dr("FName"))) & "'"
                     End If
                     If dr("FSFZH") <> "" Then
-                        Dim sFzh As String
+                        Dim sBirthDay As String
                         If IsDBNull(dr("FBirthDay")) Then
 
                             ' An 18-character ID gives year, month and day from characters 7-10,
                             ' 11-12 and 13-14. Any other length is read as the 15-character form:
                             ' a two-digit year at 7-8 with "19" prefixed, then month and day.
-                            sFzh = IIf(Len(dr("FSfzh")) = 18, Mid(dr("FSfzh"), 7, 4) & "-" & Mid(dr("FSfzh"), 11, 2) & "-" & Mid(dr("FSfzh"), 13, 2), _
+                            sBirthDay = IIf(Len(dr("FSfzh")) = 18, Mid(dr("FSfzh"), 7, 4) & "-" & Mid(dr("FSfzh"), 11, 2) & "-" & Mid(dr("FSfzh"), 13, 2), _
                             "19" & Mid(dr("FSfzh"), 7, 2) & "-" & Mid(dr("FSfzh"), 9, 2) & "-" & Mid(dr("FSfzh"), 11, 2))
                             ' The birthday is written only when it was empty and the derived text
                             ' parses as a date.
-                            If IsDate(sFzh) Then
-                                sSql = sSql & IIf(sSql <> "", ",", "") & "FBirthDay='" & Easy.Win.EasyFC.SQLEncode(sFzh) & "'"
+                            If IsDate(sBirthDay) Then
+                                sSql = sSql & IIf(sSql <> "", ",", "") & "FBirthDay='" & Easy.Win.EasyFC.SQLEncode(sBirthDay) & "'"
                             End If
                         End If
                         If dr("FSex") = "" Then
