@@ -136,10 +136,10 @@ Module ModMain
     ''' for this program is shown instead.
     ''' </summary>
     Public Sub OpenHelp()
-        Dim s As String
-        s = Application.StartupPath & "\通用人事工资管理系统帮助.chm"
-        If File.Exists(s) Then
-            Process.Start(s)
+        Dim sHelpFile As String
+        sHelpFile = Application.StartupPath & "\通用人事工资管理系统帮助.chm"
+        If File.Exists(sHelpFile) Then
+            Process.Start(sHelpFile)
         Else
             EasyUser.Help(My.Forms.frmMain, EasyUser.ProgramName)
         End If
